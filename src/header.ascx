@@ -1,0 +1,2 @@
+<%@ Control Language="vb" Inherits="header" %>
+<h1>Online voting</h1>

@@ -1,0 +1,3 @@
+Public Class header
+    Inherits System.Web.UI.UserControl
+End Class
