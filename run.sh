@@ -7,7 +7,7 @@ export PORT=${PORT:-8080}
 dotnet build -nologo -v q src/App.vbproj
 [ -f src/voting.mdb ] || sqlite3 src/voting.mdb < src/voting.sql
 tmp=$(mktemp -d)
-trap 'kill $(jobs -p) 2>/dev/null; rm -r "$tmp"' EXIT
+trap 'kill $(jobs -p) 2>/dev/null; wait; rm -r "$tmp"' EXIT
 echo "pid $tmp/nginx.pid; events {} http { access_log off; server { listen 127.0.0.1:$PORT; root src;
   location / { include /etc/nginx/fastcgi.conf; fastcgi_pass 127.0.0.1:$((PORT + 1)); } } }" > "$tmp/nginx.conf"
 PATH="$PWD/stubs:$PATH" fastcgi-mono-server4 /applications=/:"$PWD/src/" /socket=tcp:127.0.0.1:$((PORT + 1)) &
