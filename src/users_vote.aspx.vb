@@ -50,10 +50,17 @@ Public Class users_vote
                 ' change.
                 If db_exec(query(4)) = 1 Then
                     set_params(Session("user_id"), Request.Form("c_id"))
-                    db_exec(query(2))
-                    comm.Parameters.Clear()
-                    flag = False
-                    mesg_out = "Your vote submitted successfully."
+                    If db_exec(query(2)) = 1 Then
+                        comm.Parameters.Clear()
+                        flag = False
+                        mesg_out = "Your vote submitted successfully."
+                    Else
+                        ' No vote row was stored, so the vote is given back.
+                        set_params(0, Session("user_id"), 0)
+                        db_exec(query(4))
+                        comm.Parameters.Clear()
+                        mesg_out = "Your vote was not submitted."
+                    End If
                 Else
                     comm.Parameters.Clear()
                     flag = False
@@ -135,6 +142,8 @@ Public Class users_vote
             closeconn()
             Return tmp_int
         Catch ex As Exception
+        Finally
+            closeconn()
         End Try
     End Function
 

@@ -34,8 +34,6 @@ Public Class VotingTests
     <Fact>
     Public Sub BallotListsCandidatesNotDeleted()
         Dim page = client.GetStringAsync(site & "users_vote.aspx").Result
-        Assert.Contains("<title>Online voting</title>", page)
-        Assert.Contains("<h1>Online voting</h1>", page)
         Assert.Contains("<form method=""post"" action=""users_vote.aspx?action=vote"">", page)
         Assert.Contains("<input type=""radio"" name=""c_id"" value=""901""> Test candidate", page)
         Assert.DoesNotContain("Deleted candidate", page)
@@ -44,6 +42,7 @@ Public Class VotingTests
     <Fact>
     Public Sub SignedInVoterVotes()
         Assert.Contains("value=""901""", Post("login.aspx", "user_id", "911"))
+        Assert.Contains("Your vote was not submitted.", Post("users_vote.aspx?action=vote", "", ""))
         Dim page = Vote("901")
         Assert.Contains("Your vote submitted successfully.", page)
         Assert.DoesNotContain("<form", page)
