@@ -112,8 +112,6 @@ Public Class users_vote
     Dim comm As OleDbCommand
     Dim dr As OleDbDataReader
     Dim da As OleDbDataAdapter
-    Dim tmp_obj As Object
-    Dim tmp_int As Integer
 
     Public Sub openconn()
         If conn.State <> ConnectionState.Open Then
@@ -138,9 +136,7 @@ Public Class users_vote
         Try
             openconn()
             comm.commandtext = query
-            tmp_int = comm.ExecuteNonQuery()
-            closeconn()
-            Return tmp_int
+            Return comm.ExecuteNonQuery()
         Catch ex As Exception
         Finally
             closeconn()
@@ -151,9 +147,7 @@ Public Class users_vote
         Try
             openconn()
             comm.commandtext = query
-            tmp_obj = comm.ExecuteScalar()
-            closeconn()
-            Return tmp_obj
+            Return comm.ExecuteScalar()
         Catch ex As Exception
         Finally
             closeconn()
